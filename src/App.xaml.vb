@@ -1,0 +1,13 @@
+Partial Public Class Application
+
+  ''' <summary>
+  ''' Returns assembly metadata, built fresh on each call.
+  ''' </summary>
+  <Global.System.Diagnostics.DebuggerHiddenAttribute()> _
+  Friend ReadOnly Property Info() As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+    Get
+      Return New Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Global.System.Reflection.Assembly.GetExecutingAssembly())
+    End Get
+  End Property
+
+End Class
