@@ -130,7 +130,7 @@ Public Class MainWindow
     comboZoom.SelectedIndex = If(My.Settings.Zoom = 100, 1, If(My.Settings.Zoom < 100, 0, 2))
     MyWebControl.Source = Utilities.ToUri(CType(comboStart.SelectedItem, ComboBoxItem).Tag)
 
-    ' Runs on every completed frame load and reapplies the zoom and window size each time.
+    ' Runs on every completed frame load and reapplies the zoom each time; the window size only once.
     AddHandler MyWebControl.LoadingFrameComplete, AddressOf resized2
     HideSettings()
   End Sub
@@ -178,6 +178,8 @@ Public Class MainWindow
   Private Sub resized2(sender As Object, e As Awesomium.Core.FrameEventArgs)
     MyWebControl.Zoom = My.Settings.Zoom
     MyWebControl.Margin = New System.Windows.Thickness(0, MarginOffset, 0, 0)
+    If RenderedOnce Then Return
+    RenderedOnce = True
     If My.Settings.RememberSize AndAlso My.Settings.LastWidth > 0 AndAlso My.Settings.LastHeight > 0 Then
       Me.Width = My.Settings.LastWidth
       Me.Height = My.Settings.LastHeight
