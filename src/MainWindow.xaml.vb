@@ -36,7 +36,7 @@ Public Class MainWindow
   ''' The window handle exists by Loaded, so the system menu and the message hook can only be set up
   ''' here.
   ''' </summary>
-  Private Sub Window1_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
+  Private Sub MainWindow_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
     Dim hMenu As IntPtr = GetSystemMenu(Me.Handle, False)
 
     ' Items are inserted one after another at zero-based positions 5, 6 and 7, giving a separator
@@ -97,7 +97,7 @@ Public Class MainWindow
 
   Public Sub New()
     InitializeComponent()
-    AddHandler Loaded, AddressOf Window1_Loaded
+    AddHandler Loaded, AddressOf MainWindow_Loaded
     MySettingsControl = gbSettings
 
     Title = "GooMUI"
@@ -123,7 +123,7 @@ Public Class MainWindow
 
     MyWebControl.WebSession = session
 
-    g1.Children.Add(MyWebControl)
+    gridMain.Children.Add(MyWebControl)
 
     ' Setting the index raises comboZoom_SelectionChanged, which uses MyWebControl, so this must
     ' come after it exists. A saved 90 selects index 0.
@@ -131,7 +131,7 @@ Public Class MainWindow
     MyWebControl.Source = Utilities.ToUri(CType(comboStart.SelectedItem, ComboBoxItem).Tag)
 
     ' Runs on every completed frame load and reapplies the zoom each time; the window size only once.
-    AddHandler MyWebControl.LoadingFrameComplete, AddressOf resized2
+    AddHandler MyWebControl.LoadingFrameComplete, AddressOf MyWebControl_LoadingFrameComplete
     HideSettings()
   End Sub
 
@@ -175,7 +175,7 @@ Public Class MainWindow
     MySettingsControl.Visibility = Visibility.Hidden
   End Sub
 
-  Private Sub resized2(sender As Object, e As Awesomium.Core.FrameEventArgs)
+  Private Sub MyWebControl_LoadingFrameComplete(sender As Object, e As Awesomium.Core.FrameEventArgs)
     MyWebControl.Zoom = My.Settings.Zoom
     MyWebControl.Margin = New System.Windows.Thickness(0, MarginOffset, 0, 0)
     If RenderedOnce Then Return
