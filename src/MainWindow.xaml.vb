@@ -27,8 +27,7 @@ Public Class MainWindow
 
   Public ReadOnly Property Handle() As IntPtr
     Get
-      Dim helper As New WindowInteropHelper(Me)
-      Return helper.Handle
+      Return New WindowInteropHelper(Me).Handle
     End Get
   End Property
 
@@ -62,8 +61,6 @@ Public Class MainWindow
         Case _AboutSysMenuID
           MessageBox.Show("GooMUI v 1.0 - by Dev_K" + vbCrLf + vbCrLf + "http://goomui.example", "About", MessageBoxButton.OK, MessageBoxImage.None)
           handled = True
-        Case Else
-
       End Select
     End If
     Return IntPtr.Zero
@@ -109,19 +106,15 @@ Public Class MainWindow
     If Not Directory.Exists(ExecutableDirectory & "\cache") Then
       Directory.CreateDirectory(ExecutableDirectory & "\cache")
     End If
-    Dim Config As New WebConfig
     ' WebCore must be initialized before any WebControl or session is created, and it is shut down
     ' on closing.
-    WebCore.Initialize(Config)
+    WebCore.Initialize(New WebConfig)
 
     MyWebControl = New WebControl
 
-    Dim session As WebSession
     Dim settings As New WebPreferences With {.Databases = True, .Plugins = True, .AllowInsecureContent = False}
 
-    session = WebCore.CreateWebSession(ExecutableDirectory & "\cache", settings)
-
-    MyWebControl.WebSession = session
+    MyWebControl.WebSession = WebCore.CreateWebSession(ExecutableDirectory & "\cache", settings)
 
     gridMain.Children.Add(MyWebControl)
 
